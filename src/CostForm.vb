@@ -267,6 +267,14 @@ Public Class CostForm
 
     '
     Private Sub LoadAU_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LoadAU.Click
+        ' Loads the interface database into AU without calculating costs.
+        Call CleanUpData()
+        Call GetInterfaceDBData()
+    End Sub
+
+    '
+    Private Sub Close_Renamed_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Close_Renamed.Click
+        Me.ParentForm.Close()
     End Sub
 
     '
