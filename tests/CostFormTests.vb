@@ -1,5 +1,3 @@
-Imports Mono.Data.Sqlite
-
 Public Class CostFormTests
 
     Private Window As Form
@@ -57,7 +55,6 @@ Public Class CostFormTests
                                     "Priority(""T2"")" & vbTab & "2", "ContractMax(""U1"")" & vbTab & "1000"}
             Assert.Contains(vbTab & Line & vbLf, Flowsheet())
         Next
-        Window.Close()
     End Sub
 
     <Fact> Public Sub OptBasisCountsEachTierForItsPeriod()
@@ -65,7 +62,6 @@ Public Class CostFormTests
         Click("RefreshData")
 
         Assert.Equal("Total cost 970.00", Control.Controls("TextWindow").Text.Split(vbLf).Last())
-        Window.Close()
     End Sub
 
     <Fact> Public Sub LoadAUWritesTheFlowsheetWithoutCosts()
@@ -74,7 +70,6 @@ Public Class CostFormTests
 
         Assert.Contains("ContractMax(""T1"")" & vbTab & "100", Flowsheet())
         Assert.Equal("", Control.Controls("TextWindow").Text.Trim())
-        Window.Close()
     End Sub
 
     <Fact> Public Sub CloseClosesTheWindow()
@@ -90,7 +85,6 @@ Public Class CostFormTests
 
         Assert.Contains("EOF", Messages.ToString())
         Assert.Equal("Total cost 0.00", Control.Controls("TextWindow").Text)
-        Window.Close()
     End Sub
 
 End Class

@@ -5,7 +5,6 @@
 '----------------------------------------------------------------------------------------------
 
 Public Enum CursorLocationEnum
-    adUseServer = 2
     adUseClient = 3
 End Enum
 
