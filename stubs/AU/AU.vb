@@ -81,7 +81,7 @@ Public Class Flowsheet
     End Function
 
     ' One variable a line, tab-separated: block name, variable path, value. A value in braces
-    ' is a set of strings, {} an empty one.
+    ' is a set of strings, {} an empty one; any other value is a number.
     Public Sub Read(ByVal FileName As String)
         Dim Parts() As String
         Dim aVar As Variable
@@ -93,10 +93,8 @@ Public Class Flowsheet
             If Parts(2).StartsWith("{") Then
                 aVar.Value = New StringSet
                 aVar.Value.AddValues(Parts(2).Trim("{"c, "}"c).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
-            ElseIf IsNumeric(Parts(2)) Then
-                aVar.Value = Val(Parts(2))
             Else
-                aVar.Value = Parts(2)
+                aVar.Value = Val(Parts(2))
             End If
             Blocks(Parts(0)).Variables.Add(aVar)
         Next
