@@ -66,12 +66,10 @@ Public Class CostForm
         Period_Length = 1.0#
 
         Try
-            ' Set the correct cost basis
-            AUVersion = Strings.Left(AUapp.Application.Version, 4)
-            Call SetCostBasis()
-
-
             If AUapp IsNot Nothing Then
+                ' Set the correct cost basis
+                AUVersion = Strings.Left(AUapp.Application.Version, 4)
+                Call SetCostBasis()
                 DBpath = AUapp.Application.ApplicationData("AUOptimiser.Oleinterface").GetInterfaceDB
                 Call AUapp.Application.Msg(DBpath)
             Else

@@ -24,11 +24,11 @@ Public Class Tiers
 			' Source tiers unchanged.
 			oNew.Copy(Source.Item(CInt(iCt)))
 			
-			' Copied items are keyed by sKey, not by their own Tier_TierID.
+			' Copied items are keyed by sKey and their position, not by their own Tier_TierID.
 			If Len(sKey) = 0 Then
 				mCol.Add(oNew)
 			Else
-				mCol.Add(oNew, sKey)
+				mCol.Add(oNew, sKey & iCt)
 			End If
 			
 			oNew = Nothing

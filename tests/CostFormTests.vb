@@ -44,6 +44,22 @@ Public Class CostFormTests
     End Function
 
     <Fact> Public Sub TestWritesTheTiersAndShowsTheCosts()
+        Dim Shown As Boolean
+        Dim Answer As New Timer With {.Interval = 200}
+
+        ' Before any control context is set, Test says so in a message box and shows no costs.
+        AddHandler Answer.Tick, Sub()
+                                    For Each Box As Form In Application.OpenForms
+                                        If Box.Modal Then Shown = True : Box.Close() : Exit For
+                                    Next
+                                End Sub
+        Control = New CostForm
+        Answer.Start()
+        Click("RefreshData")
+        Answer.Stop()
+        Assert.True(Shown)
+        Assert.Equal("Total cost 0.00", Control.Controls("TextWindow").Text)
+
         Dock("")
         Click("RefreshData")
 

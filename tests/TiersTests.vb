@@ -11,6 +11,8 @@ Public Class TiersTests
         Assert.Equal(0.3, Source.Item("T2").Tier_VariableCost)
         Assert.Equal("T2", Source.Item(2).Tier_TierID)
 
+        Copy.CopyClass(Source, "C")
+        Assert.Equal("T2", Copy.Item("C2").Tier_TierID)
         Copy.CopyClass(Source)
         Copy.Item(1).Tier_Flow = 100
         Assert.Equal(25, Copy.Item(1).GetTierCost(), 9)
