@@ -22,7 +22,7 @@ Public Class Tiers
 			oNew = New Tier
 			' Each item is a new Tier filled by Copy, so later edits to the copies leave the
 			' Source tiers unchanged.
-			oNew.Copy(Source.Item(CInt(iCt)))
+			oNew.Copy(Source.Item(iCt))
 			
 			' Copied items are keyed by sKey and their position, not by their own Tier_TierID.
 			If Len(sKey) = 0 Then
